@@ -177,7 +177,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Db As Database
         Friend Handle As Long
         Friend OwnerId As ObjectId
-        Private pErased As Boolean
+        Friend Erased As Boolean
 
         Public ReadOnly Property ObjectId As ObjectId
             Get
@@ -199,7 +199,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property IsErased As Boolean
             Get
-                Return pErased
+                Return Erased
             End Get
         End Property
 
@@ -210,7 +210,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
 
         Public Overridable Sub [Erase]()
-            pErased = True
+            Erased = True
         End Sub
 
         ''' <summary>newObject takes this object's id and place; this object leaves the database.</summary>
@@ -294,10 +294,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return id
         End Function
 
-        ''' <summary>Erases every entity (used by unloading and resolving xrefs).</summary>
+        ''' <summary>Erases every entity, proxies too (used by unloading and resolving xrefs).</summary>
         Friend Sub Clear()
             For Each id As ObjectId In Me
-                id.Obj.Erase()
+                id.Obj.Erased = True
             Next
             Ids.Clear()
         End Sub

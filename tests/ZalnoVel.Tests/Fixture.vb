@@ -73,4 +73,9 @@ Module Fixture
         Return said
     End Function
 
+    ''' <summary>Clicks as a user would; a message box that opens meanwhile fails the test.</summary>
+    Sub Click(click As Action)
+        Assert.Equal("", Answering(click))
+    End Sub
+
 End Module
