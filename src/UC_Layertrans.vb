@@ -103,6 +103,7 @@ Public Class UC_Layertrans
 
             If res = Windows.Forms.DialogResult.OK Then
                 Dim savedirectory As String = IO.Path.GetDirectoryName(dlgSaveFile.FileName)
+                My.Settings.as_LastLayerSavePath = savedirectory
                 Dim savefilename As String = IO.Path.GetFileName(dlgSaveFile.FileName)
                 If Not savefilename.Contains(".") Then savefilename &= ".ISHLAY"
                 Dim savefullfilename As String = IO.Path.Combine(savedirectory, savefilename)
@@ -164,6 +165,7 @@ Public Class UC_Layertrans
 
             If res = Windows.Forms.DialogResult.OK Then
 
+                My.Settings.as_LastLayerSavePath = IO.Path.GetDirectoryName(dlgSaveFile.FileName)
                 filestream = New IO.FileStream(dlgSaveFile.FileName, IO.FileMode.Open)
                 Dim binformatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
                 binformatter.AssemblyFormat = Runtime.Serialization.Formatters.FormatterAssemblyStyle.Simple
@@ -217,8 +219,10 @@ Public Class UC_Layertrans
             Next
 
             acadTrans.Commit()
-            Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
-            axDoc.PurgeAll()
+            If Me.cmd_DoPurge.Checked Then
+                Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
+                axDoc.PurgeAll()
+            End If
 
         Catch ex As Exception
             MsgBox("Es ist folgender Fehler aufgetreten:" & vbNewLine & ex.ToString)
@@ -311,7 +315,7 @@ Public Class UC_Layertrans
                     For Each objID As ObjectId In modelSpace
                         Dim ent As Entity = DirectCast(AcadTrans.GetObject(objID, OpenMode.ForWrite, False, True), Entity)
                         If ent.GetType.ToString = selectedEntity.GetType.ToString AndAlso ent.Layer = selectedEntity.Layer Then
-                            CurElements.Add(New cACADElementInfo(selectedEntity))
+                            CurElements.Add(New cACADElementInfo(ent))
                         End If
                     Next
 
@@ -323,7 +327,7 @@ Public Class UC_Layertrans
                         For Each blockObjId As ObjectId In oBlockTableRecord
                             Dim ent As Entity = DirectCast(AcadTrans.GetObject(blockObjId, OpenMode.ForWrite, False, True), Entity)
                             If ent.GetType.ToString = selectedEntity.GetType.ToString AndAlso ent.Layer = selectedEntity.Layer Then
-                                CurElements.Add(New cACADElementInfo(selectedEntity))
+                                CurElements.Add(New cACADElementInfo(ent))
 
                             End If
                         Next
