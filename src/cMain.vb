@@ -178,7 +178,7 @@ Public Class TORTERIOHighlightDetaillayer
     End Function
     Public Function RemoveLayer2Hightlight(ByVal Lay2Remove As String) As String
         Try
-            pOverRule.Layers2HighLight.Add(Lay2Remove)
+            pOverRule.Layers2HighLight.Remove(Lay2Remove)
         Catch ex As System.Exception
         End Try
     End Function
