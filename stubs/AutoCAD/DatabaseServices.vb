@@ -234,7 +234,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Class LayerTableRecord
         Inherits SymbolTableRecord
 
-        Friend LinetypeName As String = "Continuous"
+        Friend Linetype As String = "Continuous"
         Public Property Color As Color = Color.FromColorIndex(ColorMethod.ByAci, 7)
         Public Property LineWeight As LineWeight = LineWeight.ByLineWeightDefault
         Public Property IsFrozen As Boolean
@@ -244,15 +244,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property LinetypeObjectId As ObjectId
             Get
-                Return Db.Table(Db.LinetypeTableId).Find(LinetypeName)
+                Return Db.Table(Db.LinetypeTableId).Find(Linetype)
             End Get
             Set(value As ObjectId)
-                LinetypeName = CType(value.Obj, LinetypeTableRecord).Name
+                Linetype = CType(value.Obj, LinetypeTableRecord).Name
             End Set
         End Property
 
         Friend Sub CopyFrom(other As LayerTableRecord)
-            LinetypeName = other.LinetypeName
+            Linetype = other.Linetype
             Color = other.Color
             LineWeight = other.LineWeight
             IsFrozen = other.IsFrozen
@@ -366,46 +366,29 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public MustInherit Class Entity
         Inherits DBObject
 
-        Friend LayerName As String = "0"
-        Friend LinetypeName As String = "ByLayer"
         ''' <summary>The defining points: two for a line, the position for the others.</summary>
         Friend Pts As Point3d() = {New Point3d(0, 0, 0)}
         Public Property Color As Color = Color.FromColorIndex(ColorMethod.ByLayer, 256)
         Public Property LineWeight As LineWeight = LineWeight.ByLayer
 
-        Public Property Layer As String
-            Get
-                Return LayerName
-            End Get
-            Set(value As String)
-                LayerName = value
-            End Set
-        End Property
+        Public Property Layer As String = "0"
+        Public Property Linetype As String = "ByLayer"
 
         Public Property LayerId As ObjectId
             Get
-                Return Db.Table(Db.LayerTableId).Find(LayerName)
+                Return Db.Table(Db.LayerTableId).Find(Layer)
             End Get
             Set(value As ObjectId)
-                LayerName = CType(value.Obj, LayerTableRecord).Name
-            End Set
-        End Property
-
-        Public Property Linetype As String
-            Get
-                Return LinetypeName
-            End Get
-            Set(value As String)
-                LinetypeName = value
+                Layer = CType(value.Obj, LayerTableRecord).Name
             End Set
         End Property
 
         Public Property LinetypeId As ObjectId
             Get
-                Return Db.Table(Db.LinetypeTableId).Find(LinetypeName)
+                Return Db.Table(Db.LinetypeTableId).Find(Linetype)
             End Get
             Set(value As ObjectId)
-                LinetypeName = CType(value.Obj, LinetypeTableRecord).Name
+                Linetype = CType(value.Obj, LinetypeTableRecord).Name
             End Set
         End Property
 
@@ -427,7 +410,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend MustOverride ReadOnly Property Kind As String
 
         Friend Overridable Function ToRecord() As String
-            Return String.Join(vbTab, {Kind, LayerName, Color.ColorIndex.ToString(), LinetypeName, CInt(LineWeight).ToString()}.Concat(Pts.Select(Function(p) p.ToString())))
+            Return String.Join(vbTab, {Kind, Layer, Color.ColorIndex.ToString(), Linetype, CInt(LineWeight).ToString()}.Concat(Pts.Select(Function(p) p.ToString())))
         End Function
 
         ''' <summary>Builds an entity from the TAB-separated fields of one record, or Nothing.</summary>
@@ -440,9 +423,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case "PROXY" : ent = New ProxyEntity() With {.EraseAllowed = f(6) = "E"}
                 Case Else : Return Nothing
             End Select
-            ent.LayerName = f(1)
+            ent.Layer = f(1)
             ent.Color = Color.FromColorIndex(ColorMethod.ByAci, Short.Parse(f(2), CultureInfo.InvariantCulture))
-            ent.LinetypeName = f(3)
+            ent.Linetype = f(3)
             ent.LineWeight = CType(Integer.Parse(f(4), CultureInfo.InvariantCulture), LineWeight)
             ent.Pts = f.Skip(5).Take(ent.Pts.Length).Select(AddressOf Point3d.Parse).ToArray()
             Return ent
@@ -652,7 +635,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     Case "LAYER"
                         Dim layer As LayerTableRecord = GetRecord(Of LayerTableRecord)(LayerTableId, f(1))
                         layer.Color = Color.FromColorIndex(ColorMethod.ByAci, Short.Parse(f(2), CultureInfo.InvariantCulture))
-                        layer.LinetypeName = f(3)
+                        layer.Linetype = f(3)
                         layer.LineWeight = CType(Integer.Parse(f(4), CultureInfo.InvariantCulture), LineWeight)
                         layer.IsFrozen = f(5).Contains("F")
                         layer.IsLocked = f(5).Contains("L")
@@ -676,7 +659,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim lines As New List(Of String) From {"CLAYER" & vbTab & ClayerName}
             For Each layer As LayerTableRecord In Records(Of LayerTableRecord)(LayerTableId)
                 Dim flags As String = If(layer.IsFrozen, "F", "") & If(layer.IsLocked, "L", "") & If(layer.IsPlottable, "", "N")
-                lines.Add(String.Join(vbTab, "LAYER", layer.Name, layer.Color.ColorIndex, layer.LinetypeName, CInt(layer.LineWeight), If(flags = "", "-", flags)))
+                lines.Add(String.Join(vbTab, "LAYER", layer.Name, layer.Color.ColorIndex, layer.Linetype, CInt(layer.LineWeight), If(flags = "", "-", flags)))
             Next
             For Each block As BlockTableRecord In Records(Of BlockTableRecord)(BlockTableId)
                 If block.IsXref Then
@@ -704,7 +687,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' <summary>Copies source into owner; its layer and block come along under prefix & name.</summary>
         Friend Function Import(source As Entity, owner As BlockTableRecord, prefix As String, replace As Boolean) As ObjectId
             Dim copy As Entity = source.CloneEntity()
-            copy.LayerName = ImportLayer(source.Db, source.LayerName, prefix, replace)
+            copy.Layer = ImportLayer(source.Db, source.Layer, prefix, replace)
             Dim reference As BlockReference = TryCast(copy, BlockReference)
             If reference IsNot Nothing Then
                 Dim sourceBlock As ObjectId = source.Db.Table(source.Db.BlockTableId).Find(reference.BlockName)
