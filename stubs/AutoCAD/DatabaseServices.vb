@@ -715,7 +715,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         ''' <summary>Loads the xref's file (as stored, else beside this drawing) into its block: layers become
-        ''' XREF|LAYER (existing ones keep their state), blocks XREF|BLOCK.</summary>
+        ''' XREF|LAYER (existing ones keep their state), blocks XREF|BLOCK (existing ones get the file's content again).</summary>
         Friend Sub ResolveXref(xref As BlockTableRecord)
             xref.Clear()
             Dim path As String = xref.PathName
@@ -725,6 +725,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             source.ReadDwgFile(path, FileShare.Read, False, "")
             For Each layer As LayerTableRecord In source.Records(Of LayerTableRecord)(source.LayerTableId)
                 ImportLayer(source, layer.Name, xref.Name & "|", False)
+            Next
+            For Each block As BlockTableRecord In source.Records(Of BlockTableRecord)(source.BlockTableId)
+                Dim target As ObjectId = Table(BlockTableId).Find(xref.Name & "|" & block.Name)
+                If block.IsLayout OrElse target.IsNull Then Continue For
+                CType(target.Obj, BlockTableRecord).Clear()
+                For Each id As ObjectId In block
+                    Import(CType(id.Obj, Entity), CType(target.Obj, BlockTableRecord), xref.Name & "|", False)
+                Next
             Next
             For Each id As ObjectId In source.ModelSpaceRecord
                 Import(CType(id.Obj, Entity), xref, xref.Name & "|", False)

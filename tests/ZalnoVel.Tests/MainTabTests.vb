@@ -42,6 +42,7 @@ Public Class MainTabTests
         Assert.DoesNotContain(saved, Function(l) l.StartsWith("PROXY"))
         Assert.Single(saved, Function(l) l.StartsWith("POINT"))
         Assert.Equal({"DBPoint", "BlockReference", "Line"}, Block(doc, "A").Select(Function(e) e.GetType().Name))
+        Assert.DoesNotContain(Block(doc, "A|CHAIR"), Function(e) TypeOf e Is ProxyEntity)
     End Sub
 
     <Fact>
