@@ -684,19 +684,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        ''' <summary>Copies source into owner; its layer and block come along under prefix & name.</summary>
-        Friend Function Import(source As Entity, owner As BlockTableRecord, prefix As String, replace As Boolean) As ObjectId
+        ''' <summary>Copies source into owner; its layer and block come along under prefix & name. Replace overwrites
+        ''' existing layers and blocks of that name, replaceBlocks only the blocks.</summary>
+        Friend Function Import(source As Entity, owner As BlockTableRecord, prefix As String, replace As Boolean, Optional replaceBlocks As Boolean = False) As ObjectId
             Dim copy As Entity = source.CloneEntity()
             copy.Layer = ImportLayer(source.Db, source.Layer, prefix, replace)
             Dim reference As BlockReference = TryCast(copy, BlockReference)
             If reference IsNot Nothing Then
                 Dim sourceBlock As ObjectId = source.Db.Table(source.Db.BlockTableId).Find(reference.BlockName)
                 Dim name As String = prefix & reference.BlockName
-                If Not sourceBlock.IsNull AndAlso (replace OrElse Table(BlockTableId).Find(name).IsNull) Then
+                If Not sourceBlock.IsNull AndAlso (replace OrElse replaceBlocks OrElse Table(BlockTableId).Find(name).IsNull) Then
                     Dim block As BlockTableRecord = GetRecord(Of BlockTableRecord)(BlockTableId, name)
                     block.Clear()
                     For Each ent As ObjectId In CType(sourceBlock.Obj, BlockTableRecord)
-                        Import(CType(ent.Obj, Entity), block, prefix, replace)
+                        Import(CType(ent.Obj, Entity), block, prefix, replace, replaceBlocks)
                     Next
                 End If
                 reference.BlockName = name
@@ -726,16 +727,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each layer As LayerTableRecord In source.Records(Of LayerTableRecord)(source.LayerTableId)
                 ImportLayer(source, layer.Name, xref.Name & "|", False)
             Next
-            For Each block As BlockTableRecord In source.Records(Of BlockTableRecord)(source.BlockTableId)
-                Dim target As ObjectId = Table(BlockTableId).Find(xref.Name & "|" & block.Name)
-                If block.IsLayout OrElse target.IsNull Then Continue For
-                CType(target.Obj, BlockTableRecord).Clear()
-                For Each id As ObjectId In block
-                    Import(CType(id.Obj, Entity), CType(target.Obj, BlockTableRecord), xref.Name & "|", False)
-                Next
-            Next
             For Each id As ObjectId In source.ModelSpaceRecord
-                Import(CType(id.Obj, Entity), xref, xref.Name & "|", False)
+                Import(CType(id.Obj, Entity), xref, xref.Name & "|", False, True)
             Next
         End Sub
 
