@@ -52,7 +52,8 @@ Public Module ImportXRef
             Next
 
 
-            For Each mEntID As ObjectId In mBTR
+            ' The ids are taken first: the transaction that opened model space is committed below.
+            For Each mEntID As ObjectId In mBTR.Cast(Of ObjectId).ToArray()
                 Dim mEnt As Entity = mTransaction.GetObject(mEntID, OpenMode.ForWrite, False, True)
                 If TypeOf (mEnt) Is BlockReference Then
                     Dim mBR As BlockReference = mEnt
@@ -60,25 +61,28 @@ Public Module ImportXRef
                         Dim mBTR2 As BlockTableRecord = mTransaction.GetObject(mBR.BlockTableRecord, OpenMode.ForRead)
                         If mBTR2.IsFromExternalReference AndAlso mBTR2.PathName.Length > 0 Then
                             ' Each xref load runs in its own transaction. Earlier changes are
-                            ' committed first, and the load is committed right after.
-                            mTransaction.Commit()
-                            mTransaction = mDocument.Database.TransactionManager.StartTransaction
+                            ' committed first, and the load is committed right after, so path and
+                            ' transform are read while the reference is still open.
                             Dim mString2Load As String = mBTR2.PathName
+                            Dim mXRefMat As Matrix3d = mBR.BlockTransform
+                            mTransaction.Commit()
+                            mTransaction.Dispose()
+                            mTransaction = mDocument.Database.TransactionManager.StartTransaction
                             '<<< Hier muss die prüfung auf relativen Pfad erfolgen
                             '===========
-                            Dim mFileInfo As New System.IO.FileInfo(mBTR2.PathName)
+                            Dim mFileInfo As New System.IO.FileInfo(mString2Load)
                             ' A path that does not exist as given is treated as relative to the
                             ' folder of the open drawing.
                             If System.IO.File.Exists(mString2Load) = False Then
                                 mString2Load = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(mDocument.Name), mString2Load)
                             End If
                             '<<<<<=================
-                            LoadFromFile(mTransaction, mDocument, mString2Load, mActLayer, "", mBR.BlockTransform)
+                            LoadFromFile(mTransaction, mDocument, mString2Load, mActLayer, "", mXRefMat)
                             mTransaction.Commit()
+                            mTransaction.Dispose()
                             mTransaction = mDocument.Database.TransactionManager.StartTransaction
-                            ' LoadFromFile drops its side Database without disposing it. Forcing
-                            ' collection and finalizers releases it before the next xref file is
-                            ' read.
+                            ' Forcing collection and finalizers releases what the load left behind
+                            ' before the next xref file is read.
                             System.GC.Collect()
                             System.GC.WaitForPendingFinalizers()
                             System.GC.Collect()
@@ -94,7 +98,8 @@ Public Module ImportXRef
             mActLayer = ";" & mActLayer & ";"
             For Each mBTId As ObjectId In mBT
                 Dim mBTR3 As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForWrite)
-                If mBlkLst.ContainsKey(mBTR3.Name) = False Then
+                ' Only blocks created by the import: the xrefs themselves keep their content.
+                If mBlkLst.ContainsKey(mBTR3.Name) = False AndAlso Not mBTR3.IsFromExternalReference Then
                     For Each mEntId As ObjectId In mBTR3
                         ' The last argument opens entities even on locked layers. Erased entities
                         ' are not opened.
@@ -106,6 +111,7 @@ Public Module ImportXRef
                 End If
             Next
             '============
+            mLayerTable = mTransaction.GetObject(mDocument.Database.LayerTableId, OpenMode.ForWrite)
             For Each mLayerTableRecID As ObjectId In mLayerTable
                 Dim mLayerTableRec As LayerTableRecord = mTransaction.GetObject(mLayerTableRecID, OpenMode.ForWrite)
                 ' Only layers that were locked at the start are locked again.
@@ -114,12 +120,13 @@ Public Module ImportXRef
                 End If
             Next
             mTransaction.Commit()
+            mTransaction.Dispose()
             If mDocumentLock IsNot Nothing Then mDocumentLock.Dispose()
             Return True
         Catch ex As Exception
             MsgBox("Fehler beim Importieren" & vbCrLf & vbCrLf & ex.Message)
             ' Disposing without Commit discards every change made since the last commit.
-            mTransaction.Dispose()
+            If mTransaction IsNot Nothing Then mTransaction.Dispose()
             If mDocumentLock IsNot Nothing Then mDocumentLock.Dispose()
             Return False
         End Try
@@ -130,16 +137,18 @@ Public Module ImportXRef
     ''' transform. All errors are swallowed.
     ''' </summary>
     Private Sub LoadFromFile(ByVal ta As Transaction, ByVal doc As Document, ByVal filename As String, ByVal Layers As String, ByVal LayersDest As String, ByVal XRefmat As Matrix3d)
+        Dim db As Database = Nothing
+        Dim tr As Transaction = Nothing
         Try
             Layers = ";" & Layers & ";"
             LayersDest = ";" & LayersDest & ";"
             Dim mSpace As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(ta, doc.Database, OpenMode.ForRead)
 
             ' No default objects are created, and the database is not tied to a document.
-            Dim db As Database = New Database(False, True)
+            db = New Database(False, True)
             ' FileShare.ReadWrite lets the file be read while another process has it open.
             db.ReadDwgFile(filename, IO.FileShare.ReadWrite, False, "")
-            Dim tr As Transaction = db.TransactionManager.StartTransaction()
+            tr = db.TransactionManager.StartTransaction()
             Dim btr As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(tr, db, OpenMode.ForRead)
             '         Eine Layer Transformation durchführen
 
@@ -196,9 +205,10 @@ Public Module ImportXRef
             Next
             ' The side transaction is never committed, and the source file is not changed.
             tr.Dispose()
-            db = Nothing
+            db.Dispose()
         Catch ex As Exception
-
+            If tr IsNot Nothing Then tr.Dispose()
+            If db IsNot Nothing Then db.Dispose()
         End Try
     End Sub
 

@@ -56,10 +56,11 @@ Public Class UC_Main
             End While
 
             Dim layTable As LayerTable = trans.GetObject(doc.Database.LayerTableId, OpenMode.ForWrite)
-            ' Every layer not picked is frozen; picked layers are left as they are.
+            ' Every layer not picked is frozen; picked layers and the current layer, which cannot be
+            ' frozen, are left as they are.
             For Each layid As ObjectId In layTable
                 Dim layRec As LayerTableRecord = trans.GetObject(layid, OpenMode.ForWrite)
-                If Not selbox.ContainsKey(layRec.Name) Then
+                If Not selbox.ContainsKey(layRec.Name) AndAlso layid <> doc.Database.Clayer Then
                     layRec.IsFrozen = True
                 End If
             Next
@@ -69,10 +70,11 @@ Public Class UC_Main
             DocLock.Dispose()
 
         Catch ex As Exception
+            MsgBox("Es ist ein Fehler aufgetreten" & ControlChars.CrLf & ControlChars.CrLf & ex.Message)
             If Not trans Is Nothing Then
                 trans.Dispose()
             End If
-            DocLock.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
 
 
@@ -111,15 +113,16 @@ Public Class UC_Main
 
             doc.Database.UnloadXrefs(ids)
 
-            DocLock.Dispose()
-
             trans.Commit()
+            trans.Dispose()
+
+            DocLock.Dispose()
 
             doc.Editor.Regen()
         Catch ex As Exception
             MsgBox("Es ist ein Fehler aufgetreten" & ControlChars.CrLf & ControlChars.CrLf & ex.Message, MsgBoxStyle.Critical)
-            DocLock.Dispose()
-            trans.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
+            If Not trans Is Nothing Then trans.Dispose()
         End Try
     End Sub
 
@@ -201,6 +204,7 @@ Public Class UC_Main
             End While
             DocLock.Dispose()
         Catch ex As Exception
+            MsgBox("Es ist ein Fehler aufgetreten" & ControlChars.CrLf & ControlChars.CrLf & ex.Message)
             If Not trans Is Nothing Then
 
 
@@ -208,7 +212,7 @@ Public Class UC_Main
 
             End If
 
-            DocLock.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
     End Sub
 
@@ -317,7 +321,7 @@ Public Class UC_Main
                                                     Dim lent As Entity = xTrans.GetObject(layid, OpenMode.ForRead)
                                                     Dim layRc As LayerTableRecord = xTrans.GetObject(lent.LayerId, OpenMode.ForRead)
                                                     If Not layRc.IsFrozen Then
-                                                        If IsInFilter(lent, LL, UR) Then
+                                                        If IsInFilter(lent, LL, UR, bref.BlockTransform) Then
                                                             clids.Add(lent.ObjectId)
                                                         End If
                                                     End If
@@ -363,12 +367,14 @@ Public Class UC_Main
                                 ' in the source database are discarded. Only mTrans is committed,
                                 ' before SaveAs, so the clones are written.
                                 xTrans.Dispose()
+                                xdb.Dispose()
 
                                 ' The cropped copy is saved as <name>_CUT.dwg, derived from the
                                 ' resolved source path, and this drawing's xref definition is then
                                 ' pointed at it. The source file itself is never saved.
-                                Dim path = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(nPath).Replace(".", ""), System.IO.Path.GetFileNameWithoutExtension(nPath) & "_CUT.dwg")
+                                Dim path = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(nPath)), System.IO.Path.GetFileNameWithoutExtension(nPath) & "_CUT.dwg")
                                 mdb.SaveAs(path, DwgVersion.AC1027)
+                                mdb.Dispose()
 
                                 bTR.PathName = path
 
@@ -398,14 +404,19 @@ Public Class UC_Main
 
         Catch ex As Exception
             MsgBox("Fehler beim beschneiden von XRef" & ControlChars.CrLf & ControlChars.CrLf & ex.Message)
+            If Not trans Is Nothing Then trans.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
     End Sub
 
     <DebuggerHidden>
-    Private Function IsInFilter(ent As Entity, LL As Point3d, UR As Point3d) As Boolean
+    Private Function IsInFilter(ent As Entity, LL As Point3d, UR As Point3d, XRefmat As Matrix3d) As Boolean
         Try
 
             Dim eu = ent.GeometricExtents
+            ' The extents are in the xref's own coordinates; its transform brings them to where the
+            ' window was picked.
+            eu.TransformBy(XRefmat)
             ' This is an overlap test, not a containment test: an entity is kept if its extents
             ' touch the window at all. Example: with LL = (10,10) and UR = (20,20), extents from
             ' (5,5) to (12,12) are kept, and extents from (21,0) to (30,5) are dropped.
@@ -441,6 +452,7 @@ Public Class UC_Main
             lay = "ISHTEMP"
 
             Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
+            RemoveHandler doc.CommandEnded, AddressOf AcadCommandEnded
             AddHandler doc.CommandEnded, AddressOf AcadCommandEnded
             DocLock = doc.LockDocument
 
@@ -492,7 +504,7 @@ Public Class UC_Main
             If Not trans Is Nothing Then
                 trans.Dispose()
             End If
-            DocLock.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
     End Sub
 
@@ -573,7 +585,7 @@ Public Class UC_Main
             If Not trans Is Nothing Then
                 trans.Dispose()
             End If
-            DocLock.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
     End Sub
 
@@ -672,7 +684,7 @@ Public Class UC_Main
                                 xTrans.Dispose()
                                 ' Saved as <name>_LAY.dwg, then this drawing's xref definition is
                                 ' pointed at the new file and reloaded below.
-                                Dim path = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(nPath).Replace(".", ""), System.IO.Path.GetFileNameWithoutExtension(nPath) & "_LAY.dwg")
+                                Dim path = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(nPath)), System.IO.Path.GetFileNameWithoutExtension(nPath) & "_LAY.dwg")
                                 xdb.SaveAs(path, DwgVersion.AC1027)
                                 xdb.Dispose()
                                 bTR.PathName = path
@@ -765,6 +777,7 @@ Public Class UC_Main
                                 ' Committed before the fallback below, so successful erasures are
                                 ' kept even if a handover throws.
                                 xTrans.Commit()
+                                xTrans.Dispose()
 
                                 If failedIDs.Count > 0 Then
                                     For Each fID As ObjectId In failedIDs
@@ -784,6 +797,7 @@ Public Class UC_Main
                                 ' runs within the same minute write to the same name.
                                 Dim path = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(nPath), System.IO.Path.GetFileNameWithoutExtension(nPath) & "_NoProxy" & Now.ToString("yyyyMMdd_HHmm") & ".dwg")
                                 xdb.SaveAs(path, DwgVersion.AC1027)
+                                xdb.Dispose()
                                 bTR.PathName = path
 
                                 If Not xrefIDs.Contains(bTR.Id) Then
@@ -808,6 +822,8 @@ Public Class UC_Main
 
         Catch ex As Exception
             MsgBox("Fehler beim löschen von Proxyobjekten" & ControlChars.CrLf & ControlChars.CrLf & ex.Message)
+            If Not trans Is Nothing Then trans.Dispose()
+            If Not DocLock Is Nothing Then DocLock.Dispose()
         End Try
     End Sub
 

@@ -106,6 +106,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Overrides Function GetHashCode() As Integer
             Return Handle.GetHashCode()
         End Function
+
+        Public Shared Operator =(a As ObjectId, b As ObjectId) As Boolean
+            Return a.Equals(b)
+        End Operator
+
+        Public Shared Operator <>(a As ObjectId, b As ObjectId) As Boolean
+            Return Not a.Equals(b)
+        End Operator
     End Structure
 
     Public Class ObjectIdCollection
@@ -135,13 +143,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Structure Extents3d
-        Public ReadOnly Property MinPoint As Point3d
-        Public ReadOnly Property MaxPoint As Point3d
+        Public Property MinPoint As Point3d
+        Public Property MaxPoint As Point3d
 
         Friend Sub New(points As IEnumerable(Of Point3d))
             If Not points.Any() Then Throw New InvalidOperationException("eNullExtents")
             MinPoint = New Point3d(points.Min(Function(p) p.X), points.Min(Function(p) p.Y), points.Min(Function(p) p.Z))
             MaxPoint = New Point3d(points.Max(Function(p) p.X), points.Max(Function(p) p.Y), points.Max(Function(p) p.Z))
+        End Sub
+
+        ''' <summary>Moves both corners (Matrix3d is a translation here).</summary>
+        Public Sub TransformBy(transform As Matrix3d)
+            MinPoint = MinPoint.TransformBy(transform)
+            MaxPoint = MaxPoint.TransformBy(transform)
         End Sub
     End Structure
 
@@ -237,7 +251,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Linetype As String = "Continuous"
         Public Property Color As Color = Color.FromColorIndex(ColorMethod.ByAci, 7)
         Public Property LineWeight As LineWeight = LineWeight.ByLineWeightDefault
-        Public Property IsFrozen As Boolean
+        Private Frozen As Boolean
         Public Property IsLocked As Boolean
         Public Property IsOff As Boolean
         Public Property IsPlottable As Boolean = True
@@ -248,6 +262,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(value As ObjectId)
                 Linetype = CType(value.Obj, LinetypeTableRecord).Name
+            End Set
+        End Property
+
+        ''' <summary>The current layer cannot be frozen.</summary>
+        Public Property IsFrozen As Boolean
+            Get
+                Return Frozen
+            End Get
+            Set(value As Boolean)
+                If value AndAlso Db IsNot Nothing AndAlso Db.Clayer = ObjectId Then Throw New InvalidOperationException("eInvalidLayer")
+                Frozen = value
             End Set
         End Property
 

@@ -45,28 +45,31 @@ Public Class MainTabTests
         Assert.DoesNotContain(Block(doc, "A|CHAIR"), Function(e) TypeOf e Is ProxyEntity)
     End Sub
 
+    ''' <summary>The xref lies in a folder with a dot in its name and is inserted at 100,0: the window is
+    ''' picked in the drawing's coordinates.</summary>
     <Fact>
     Public Sub CutXRef_KeepsEntitiesTouchingTheWindowOnThawedLayers()
         Dim folder = NewFolder()
-        WriteDrawing(Path.Combine(folder, "xref", "a.dwg"), "LAYER WALL 2 Continuous 25 -", "LAYER OFF 3 Continuous -3 F",
+        WriteDrawing(Path.Combine(folder, "xref.v2", "a.dwg"), "LAYER WALL 2 Continuous 25 -", "LAYER OFF 3 Continuous -3 F",
             "LINE WALL 256 ByLayer -1 -5,1,0 1,1,0", "LINE WALL 256 ByLayer -1 30,30,0 40,40,0", "LINE OFF 256 ByLayer -1 2,2,0 3,3,0", "POINT WALL 1 ByLayer -1 9,9,0")
-        Dim doc = OpenWithAnswers(WriteDrawing(Path.Combine(folder, "host.dwg"), "XREF A " & Path.Combine(folder, "xref", "a.dwg"),
-            "INSERT 0 256 ByLayer -1 0,0,0 A"), "10,10", "0,0")
+        Dim doc = OpenWithAnswers(WriteDrawing(Path.Combine(folder, "host.dwg"), "XREF A " & Path.Combine(folder, "xref.v2", "a.dwg"),
+            "INSERT 0 256 ByLayer -1 100,0,0 A"), "110,10", "100,0")
         Dim ui As New UC_Main()
         Click(AddressOf ui.cmd_CutXRef.PerformClick)
-        Dim written = Path.Combine(folder, "xref", "a_CUT.dwg")
+        Dim written = Path.Combine(folder, "xref.v2", "a_CUT.dwg")
         Assert.Equal(written, Xref(doc, "A").PathName)
         Assert.Equal({"LINE	WALL	256	ByLayer	-1	-5,1,0	1,1,0", "POINT	WALL	1	ByLayer	-1	9,9,0"}, File.ReadAllLines(written).Where(Function(l) Not l.StartsWith("LAYER") AndAlso Not l.StartsWith("CLAYER")))
         Assert.Contains("LAYER	WALL	2	Continuous	25	-", File.ReadAllLines(written))
         Assert.Equal(2, Block(doc, "A").Count())
     End Sub
 
+    ''' <summary>The xref path climbs out of the drawing's folder: ../xref/a.dwg.</summary>
     <Fact>
     Public Sub GenLayerByBlockName_MovesInsertsOnLayer0ToBlockLayers()
         Dim folder = NewFolder()
         WriteDrawing(Path.Combine(folder, "xref", "a.dwg"), "LAYER FURN 2 Continuous -3 -", "BLOCK CHAIR", "LINE 0 256 DASHED -1 0,0,0 1,0,0", "ENDBLOCK",
             "INSERT 0 256 ByLayer -1 0,0,0 CHAIR", "INSERT FURN 256 ByLayer -1 5,0,0 CHAIR", "LINE FURN 256 Continuous -1 0,0,0 1,1,0")
-        Dim doc = OpenWithAnswers(WriteDrawing(Path.Combine(folder, "host.dwg"), "XREF A xref/a.dwg", "INSERT 0 256 ByLayer -1 0,0,0 A"))
+        Dim doc = OpenWithAnswers(WriteDrawing(Path.Combine(folder, "plan", "host.dwg"), "XREF A ../xref/a.dwg", "INSERT 0 256 ByLayer -1 0,0,0 A"))
         Dim ui As New UC_Main()
         Click(AddressOf ui.cmdGenLayerByBlockName.PerformClick)
         Dim written = Path.Combine(folder, "xref", "a_LAY.dwg")
@@ -156,6 +159,7 @@ Public Class MainTabTests
         Dim doc = HostWithTwoXrefs()
         Assert.True(ImportXRef.LoadViewFromXRefs())
         Assert.Equal({"Line WALL 0,0,0", "Line WALL 100,0,0", "Line ROOF 0,50,0"}, ModelSpaceRecords(doc))
+        Assert.Equal({"A|WALL", "A|DOOR"}, Block(doc, "A").Select(Function(e) e.Layer))
     End Sub
 
 End Class
