@@ -5,19 +5,12 @@
 Public Class PropertyComparer(Of T)
     Implements IComparer(Of T)
 
-    Private ReadOnly comparer As IComparer
+    Private comparer As IComparer
     Private propertyDescriptor As System.ComponentModel.PropertyDescriptor
     Private reverse As Integer
 
     Public Sub New(ByVal [property] As System.ComponentModel.PropertyDescriptor, ByVal direction As System.ComponentModel.ListSortDirection)
-        Me.propertyDescriptor = [property]
-        ' The property type is known only at run time, so Comparer(Of type).Default is fetched by
-        ' reflection. It is used as a non-generic IComparer, so values are compared as Object.
-        Dim comparerForPropertyType As [Type] =
-        GetType(Comparer(Of)).MakeGenericType([property].PropertyType)
-        Me.comparer = CType(comparerForPropertyType.InvokeMember("Default",
-                  System.Reflection.BindingFlags.[Static] Or System.Reflection.BindingFlags.[Public] Or System.Reflection.BindingFlags.GetProperty, Nothing, Nothing,
-                  Nothing), IComparer)
+        SetPropertyDescriptor([property])
         SetListSortDirection(direction)
     End Sub
 
@@ -28,6 +21,13 @@ Public Class PropertyComparer(Of T)
 
     Private Sub SetPropertyDescriptor(ByVal descriptor As System.ComponentModel.PropertyDescriptor)
         Me.propertyDescriptor = descriptor
+        ' The property type is known only at run time, so Comparer(Of type).Default is fetched by
+        ' reflection. It is used as a non-generic IComparer, so values are compared as Object.
+        Dim comparerForPropertyType As [Type] =
+        GetType(Comparer(Of)).MakeGenericType(descriptor.PropertyType)
+        Me.comparer = CType(comparerForPropertyType.InvokeMember("Default",
+                  System.Reflection.BindingFlags.[Static] Or System.Reflection.BindingFlags.[Public] Or System.Reflection.BindingFlags.GetProperty, Nothing, Nothing,
+                  Nothing), IComparer)
     End Sub
 
     Private Sub SetListSortDirection(ByVal direction As System.ComponentModel.ListSortDirection)
@@ -35,8 +35,7 @@ Public Class PropertyComparer(Of T)
     End Sub
 
     ''' <summary>
-    ''' The value comparer chosen in the constructor is kept. Only the descriptor and direction
-    ''' change.
+    ''' The value comparer follows the new descriptor's property type.
     ''' </summary>
     Public Sub SetPropertyAndDirection(ByVal descriptor As System.ComponentModel.PropertyDescriptor, ByVal direction As System.ComponentModel.ListSortDirection)
         SetPropertyDescriptor(descriptor)

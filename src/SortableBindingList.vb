@@ -40,9 +40,7 @@ Public Class SortableBindingList(Of T)
     End Property
 
     Protected Overrides Sub ApplySortCore(ByVal prop As PropertyDescriptor, ByVal direction As ListSortDirection)
-        ' PropertyComparer keeps the value comparer of its first property type, so a column of another
-        ' type needs a new one.
-        If comparer Is Nothing OrElse sortProperty.PropertyType IsNot prop.PropertyType Then
+        If comparer Is Nothing Then
             comparer = New PropertyComparer(Of T)(prop, direction)
         Else
             comparer.SetPropertyAndDirection(prop, direction)

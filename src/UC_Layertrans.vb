@@ -23,7 +23,9 @@ Public Class UC_Layertrans
         Me.dg_Layertable.DataSource = layerlist
 
 
+        RemoveHandler Acadapp.DocumentManager.DocumentActivated, AddressOf DocumentActivated
         AddHandler Acadapp.DocumentManager.DocumentActivated, AddressOf DocumentActivated
+        RemoveHandler Acadapp.DocumentManager.MdiActiveDocument.ImpliedSelectionChanged, AddressOf SelectionChanged
         AddHandler Acadapp.DocumentManager.MdiActiveDocument.ImpliedSelectionChanged, AddressOf SelectionChanged
 
 
@@ -80,8 +82,10 @@ Public Class UC_Layertrans
             End If
             AcadTrans.Commit()
 
-            Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
-            axDoc.PurgeAll()
+            If Me.cmd_DoPurge.Checked Then
+                Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
+                axDoc.PurgeAll()
+            End If
         Catch ex As Exception
             MsgBox("Es ist folgender Fehler aufgetreten:" & vbNewLine & ex.ToString)
         Finally
@@ -117,15 +121,18 @@ Public Class UC_Layertrans
 
                         Else
 
-                            Dim addnewLayer As Boolean = False
+                            Dim addnewLayer As Boolean = True
                             For Each entLayer As cACADElementInfo In LoadedLayernames
                                 If entLayer.Layername = entgroup.Layername AndAlso entLayer.Linetype = entgroup.Linetype AndAlso entLayer.Lineweight = entgroup.Lineweight AndAlso entLayer.Objecttype = entgroup.Objecttype AndAlso entLayer.Color = entgroup.Color Then
+                                    ' Already in the list: it takes the row's current name and mark.
+                                    entLayer.NewLayerName = entgroup.NewLayerName
+                                    entLayer.Deleteobjects = entgroup.Deleteobjects
                                     addnewLayer = False
                                     Exit For
                                 End If
                             Next
 
-                            If addnewLayer = False Then
+                            If addnewLayer = True Then
                                 LoadedLayernames.Add(DirectCast(entgroup.GetAcadElementInfo, cACADElementInfo))
 
                             End If
@@ -137,14 +144,15 @@ Public Class UC_Layertrans
                 Next
 
 
+                If LoadedLayernames Is Nothing Then LoadedLayernames = New List(Of cACADElementInfo)
                 If IO.File.Exists(savefullfilename) Then IO.File.Delete(savefullfilename)
 
-                Dim filestream As New IO.FileStream(savefullfilename, IO.FileMode.CreateNew)
-                Dim binformatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
-                binformatter.AssemblyFormat = Runtime.Serialization.Formatters.FormatterAssemblyStyle.Simple
+                Using filestream As New IO.FileStream(savefullfilename, IO.FileMode.CreateNew)
+                    Dim binformatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                    binformatter.AssemblyFormat = Runtime.Serialization.Formatters.FormatterAssemblyStyle.Simple
 
-                binformatter.Serialize(filestream, LoadedLayernames.ToArray)
-                filestream.Close()
+                    binformatter.Serialize(filestream, LoadedLayernames.ToArray)
+                End Using
 
             End If
         Catch ex As Exception
@@ -322,6 +330,8 @@ Public Class UC_Layertrans
                     Dim oBlockTable As BlockTable = DirectCast(AcadTrans.GetObject(AcadDoc.Database.BlockTableId, OpenMode.ForWrite, False, True), BlockTable)
 
                     For Each id As ObjectId In oBlockTable
+                        ' Model space was scanned above.
+                        If id = modelSpace.ObjectId Then Continue For
                         Dim oBlockTableRecord As BlockTableRecord = DirectCast(AcadTrans.GetObject(id, OpenMode.ForWrite, False, True), BlockTableRecord)
 
                         For Each blockObjId As ObjectId In oBlockTableRecord

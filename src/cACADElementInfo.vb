@@ -73,6 +73,7 @@ Public Class cACADElementInfo
         Me.ObjectID = ent.ObjectId
     End Sub
    
+    <NonSerialized()>
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs) Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
     ''' <summary>
     ''' Needed to build copies such as GetAcadElementInfo.

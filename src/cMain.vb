@@ -84,6 +84,8 @@ Public Class cMain
                             Next
                         End If
                         tRansact.Commit()
+                        tRansact.Dispose()
+                        tRansact = Nothing
                     Else
                         tRunwhile = False
                     End If
@@ -141,7 +143,7 @@ Public Class TORTERIOHighlightDetaillayer
 
     ''' <summary>
     ''' Each pick adds the picked entity's layer name to the highlight set. Regen redraws the
-    ''' drawing so the overrule shows the new layers.
+    ''' drawing so the overrule shows the new layers. Returns the picked layer names.
     ''' </summary>
     Public Function LayerIsolate() As String()
         Dim tRansact As Transaction = Nothing
@@ -167,6 +169,8 @@ Public Class TORTERIOHighlightDetaillayer
             tDoc.Editor.Regen()
 
             tRansact.Commit()
+            tRansact.Dispose()
+            Return trDocColl.Cast(Of String).ToArray()
         Catch ex As System.Exception
             If tRansact IsNot Nothing Then
                 tRansact.Dispose()
@@ -174,6 +178,7 @@ Public Class TORTERIOHighlightDetaillayer
             If tDocLock IsNot Nothing Then
                 tDocLock.Dispose()
             End If
+            MsgBox("Es ist ein Fehler beim Isolieren der Layer aufgetreten." & vbNewLine & vbNewLine & ex.Message)
         End Try
     End Function
     Public Function RemoveLayer2Hightlight(ByVal Lay2Remove As String) As String

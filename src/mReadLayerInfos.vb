@@ -6,8 +6,8 @@ Module mReadLayerInfos
 
     ''' <summary>
     ''' Returns Nothing when not registered or when an error occurs. Otherwise it returns one
-    ''' cACADElementInfo for each model-space entity, plus one for each entity of every non-xref
-    ''' block in the document's database.
+    ''' cACADElementInfo for each model-space entity, and one for each entity of every other
+    ''' non-xref block in the document's database.
     ''' </summary>
     Function ReadLayerinfos() As List(Of cACADElementInfo)
 
@@ -39,14 +39,13 @@ Module mReadLayerInfos
             For Each mBlockTableRecord As ObjectId In mBT
                 Dim mBTR1 As BlockTableRecord = mTransaction.GetObject(mBlockTableRecord, OpenMode.ForRead)
 
-                If Not mBTR1.IsFromExternalReference Then
+                If Not mBTR1.IsFromExternalReference AndAlso mBlockTableRecord <> mBTR.ObjectId Then
                     If mBTR1.Database.Filename = mDocument.Database.Filename Then
                         If mBTR1.Database.Filename.Contains("R041") Then
                             Diagnostics.Debug.Print("")
                         End If
-                        ' Model space is itself a non-xref block table record, so its entities are
-                        ' added a second time here. Entities of layouts and block definitions are
-                        ' included as well.
+                        ' Model space, read above, is left out here. Entities of paper space and block
+                        ' definitions are included.
                         For Each mEntID As ObjectId In mBTR1
                             Dim mEntity As Entity = mTransaction.GetObject(mEntID, OpenMode.ForRead)
                             Dim mAcessColor As New cACADElementInfo(mEntity)
@@ -62,7 +61,7 @@ Module mReadLayerInfos
             MsgBox("Es ist folgender Fehler aufgetreten:" & vbCrLf & ex.ToString)
         Finally
             If mTransaction IsNot Nothing Then mTransaction.Dispose()
-            mDocumentLock.Dispose()
+            If mDocumentLock IsNot Nothing Then mDocumentLock.Dispose()
         End Try
 
     End Function

@@ -36,7 +36,7 @@ Public Class LayerTabTests
         Dim doc = Selected(ui)
         Assert.Equal({"L1 Line BYLAYER ByLayer ByLayer", "L1 Line 1 DASHED LineWeight025", "L1 DBPoint BYLAYER ByLayer ByLayer"},
                      Rows(ui).Select(Function(r) String.Join(" ", r.Layername, r.Objecttype, r.Color, r.Linetype, r.Lineweight)))
-        Dim alike = Rows(ui)(0).Elements.Select(Function(e) e.ObjectID).Distinct()
+        Dim alike = Rows(ui)(0).Elements.Select(Function(e) e.ObjectID)
         Assert.Equal(2, alike.Count())
         Assert.Contains(Block(doc, "B").Single().ObjectId, alike)
     End Sub
@@ -126,13 +126,15 @@ Public Class LayerTabTests
     End Sub
 
     <Fact>
-    Public Sub SelectionInTheDrawing_SelectsItsRows()
+    Public Sub SelectionInTheDrawing_SelectsItsRows_PurgesNothingUnticked()
         Dim ui As New UC_Layertrans()
+        ui.cmd_DoPurge.Checked = False
         Dim doc = Selected(ui)
         AddHandler doc.ImpliedSelectionChanged, AddressOf ui.SelectionChanged
         Dim dashed = Block(doc, BlockTableRecord.ModelSpace).First(Function(e) e.Linetype = "DASHED").ObjectId
         Click(Sub() doc.Editor.SetImpliedSelection({dashed}))
         Assert.Equal({1}, ui.dg_Layertable.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index))
+        Assert.NotNull(Layer(doc, "UNUSED"))
     End Sub
 
     <Fact>
@@ -145,6 +147,10 @@ Public Class LayerTabTests
             headerClick.Invoke(ui.dg_Layertable, {New DataGridViewCellMouseEventArgs(column, -1, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
             Assert.Equal(expected, ui.dg_Layertable.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(column).Value)))
         Next
+        ' Then by a column of another type.
+        Rows(ui)(2).Deleteobjects = True
+        CType(ui.dg_Layertable.DataSource, ComponentModel.IBindingList).ApplySort(ComponentModel.TypeDescriptor.GetProperties(GetType(cACADElementInfoGroup))("Deleteobjects"), ComponentModel.ListSortDirection.Descending)
+        Assert.True(Rows(ui)(0).Deleteobjects)
     End Sub
 
 End Class
