@@ -9,7 +9,7 @@ Imports System.ComponentModel
 Public Class UC_Main
     Private sellayers() As String
 
-    Private Sub cmdSelectDetail_Click(sender As Object, e As EventArgs) Handles cmdIsolateLayer.Click
+    Private Sub cmdIsolateLayer_Click(sender As Object, e As EventArgs) Handles cmdIsolateLayer.Click
         Dim lay As String
         Dim ID As ObjectId
 
@@ -91,7 +91,7 @@ Public Class UC_Main
     ''' Views are imported from the xrefs first, then every external-reference definition in the
     ''' drawing is unloaded.
     ''' </summary>
-    Private Sub cmdImportIsolatedLayer_Click(sender As Object, e As EventArgs) Handles cmdImportView.Click
+    Private Sub cmdImportView_Click(sender As Object, e As EventArgs) Handles cmdImportView.Click
         Dim trans As Transaction = Nothing
         Dim DocLock As DocumentLock = Nothing
 
