@@ -40,7 +40,7 @@ Partial Class UC_Layertrans
         Me.chk_Lineweight2ByLayer = New System.Windows.Forms.CheckBox()
         Me.chk_Linetype2ByLayer = New System.Windows.Forms.CheckBox()
         Me.chk_Color2ByLayer = New System.Windows.Forms.CheckBox()
-        Me.cmd_DoPurge = New System.Windows.Forms.CheckBox()
+        Me.chk_DoPurge = New System.Windows.Forms.CheckBox()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.cmdClearList = New System.Windows.Forms.Button()
         Me.cmdSelectElementForList = New System.Windows.Forms.Button()
@@ -209,18 +209,18 @@ Partial Class UC_Layertrans
         Me.chk_Color2ByLayer.Text = "Farbe auf VonLayer"
         Me.chk_Color2ByLayer.UseVisualStyleBackColor = True
         '
-        'cmd_DoPurge
+        'chk_DoPurge
         '
-        Me.cmd_DoPurge.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.cmd_DoPurge.AutoSize = True
-        Me.cmd_DoPurge.Checked = My.MySettings.Default.as_DoLayerPurge
-        Me.cmd_DoPurge.DataBindings.Add(New System.Windows.Forms.Binding("Checked", My.MySettings.Default, "as_DoLayerPurge", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
-        Me.cmd_DoPurge.Location = New System.Drawing.Point(6, 818)
-        Me.cmd_DoPurge.Name = "cmd_DoPurge"
-        Me.cmd_DoPurge.Size = New System.Drawing.Size(188, 17)
-        Me.cmd_DoPurge.TabIndex = 9
-        Me.cmd_DoPurge.Text = "Bereinigen nach Layerbearbeitung"
-        Me.cmd_DoPurge.UseVisualStyleBackColor = True
+        Me.chk_DoPurge.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.chk_DoPurge.AutoSize = True
+        Me.chk_DoPurge.Checked = My.MySettings.Default.as_DoLayerPurge
+        Me.chk_DoPurge.DataBindings.Add(New System.Windows.Forms.Binding("Checked", My.MySettings.Default, "as_DoLayerPurge", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.chk_DoPurge.Location = New System.Drawing.Point(6, 818)
+        Me.chk_DoPurge.Name = "chk_DoPurge"
+        Me.chk_DoPurge.Size = New System.Drawing.Size(188, 17)
+        Me.chk_DoPurge.TabIndex = 9
+        Me.chk_DoPurge.Text = "Bereinigen nach Layerbearbeitung"
+        Me.chk_DoPurge.UseVisualStyleBackColor = True
         '
         'Label2
         '
@@ -264,7 +264,7 @@ Partial Class UC_Layertrans
         Me.Controls.Add(Me.chk_Lineweight2ByLayer)
         Me.Controls.Add(Me.chk_Linetype2ByLayer)
         Me.Controls.Add(Me.chk_Color2ByLayer)
-        Me.Controls.Add(Me.cmd_DoPurge)
+        Me.Controls.Add(Me.chk_DoPurge)
         Me.Controls.Add(Me.cmd_SaveLayerNames)
         Me.Controls.Add(Me.cmd_GenLayers)
         Me.Controls.Add(Me.cmd_GenLayerName)
@@ -286,7 +286,7 @@ Partial Class UC_Layertrans
     Friend WithEvents cmd_GenLayerName As System.Windows.Forms.Button
     Friend WithEvents cmd_GenLayers As System.Windows.Forms.Button
     Friend WithEvents cmd_SaveLayerNames As System.Windows.Forms.Button
-    Friend WithEvents cmd_DoPurge As System.Windows.Forms.CheckBox
+    Friend WithEvents chk_DoPurge As System.Windows.Forms.CheckBox
     Friend WithEvents cmd_LoadLayerNames As System.Windows.Forms.Button
     Friend WithEvents chk_Color2ByLayer As System.Windows.Forms.CheckBox
     Friend WithEvents chk_Linetype2ByLayer As System.Windows.Forms.CheckBox

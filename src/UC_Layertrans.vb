@@ -82,7 +82,7 @@ Public Class UC_Layertrans
             End If
             AcadTrans.Commit()
 
-            If Me.cmd_DoPurge.Checked Then
+            If Me.chk_DoPurge.Checked Then
                 Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
                 axDoc.PurgeAll()
             End If
@@ -227,7 +227,7 @@ Public Class UC_Layertrans
             Next
 
             acadTrans.Commit()
-            If Me.cmd_DoPurge.Checked Then
+            If Me.chk_DoPurge.Checked Then
                 Dim axDoc As Autodesk.AutoCAD.Interop.AcadDocument = TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(AcadDoc, True)
                 axDoc.PurgeAll()
             End If

@@ -68,7 +68,7 @@ Public Class LayerTabTests
         ui.chk_Color2ByLayer.Checked = True
         ui.chk_Linetype2ByLayer.Checked = True
         ui.chk_Lineweight2ByLayer.Checked = True
-        ui.cmd_DoPurge.Checked = purge
+        ui.chk_DoPurge.Checked = purge
         Click(AddressOf ui.cmd_GenLayers.PerformClick)
         Return doc
     End Function
@@ -128,7 +128,7 @@ Public Class LayerTabTests
     <Fact>
     Public Sub SelectionInTheDrawing_SelectsItsRows_PurgesNothingUnticked()
         Dim ui As New UC_Layertrans()
-        ui.cmd_DoPurge.Checked = False
+        ui.chk_DoPurge.Checked = False
         Dim doc = Selected(ui)
         AddHandler doc.ImpliedSelectionChanged, AddressOf ui.SelectionChanged
         Dim dashed = Block(doc, BlockTableRecord.ModelSpace).First(Function(e) e.Linetype = "DASHED").ObjectId
