@@ -70,7 +70,6 @@ Public Module ImportXRef
                             mTransaction = mDocument.Database.TransactionManager.StartTransaction
                             '<<< Hier muss die prüfung auf relativen Pfad erfolgen
                             '===========
-                            Dim mFileInfo As New System.IO.FileInfo(mString2Load)
                             ' A path that does not exist as given is treated as relative to the
                             ' folder of the open drawing.
                             If System.IO.File.Exists(mString2Load) = False Then
@@ -177,7 +176,6 @@ Public Module ImportXRef
                     If Not entId.IsErased AndAlso Not entId.IsEffectivelyErased Then
 
                         Dim ent As Entity = tr.GetObject(entId, OpenMode.ForRead)
-                        Dim mLayer As LayerTableRecord = tr.GetObject(ent.LayerId, OpenMode.ForRead)
                         ' Ignores case and matches whole names because of the surrounding ";".
                         If (Layers.ToLower.Contains(";" & ent.Layer.ToLower & ";") OrElse (Layers = String.Empty)) Then
                             sourceIds.Add(ent.ObjectId)
@@ -198,7 +196,6 @@ Public Module ImportXRef
                     ' found or transformed is skipped.
                     Dim dben As Entity = ta.GetObject(map.Lookup(sourceId).Value, OpenMode.ForWrite, False, True)
                     dben.TransformBy(XRefmat)
-                    Dim myval As String = ""
                 Catch ex As Exception
 
                 End Try

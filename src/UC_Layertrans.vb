@@ -217,8 +217,6 @@ Public Class UC_Layertrans
             acadTrans = AcadDoc.Database.TransactionManager.StartTransaction
             AcadLock = AcadDoc.LockDocument()
 
-            Dim modelSpace As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(acadTrans, AcadDoc.Database, OpenMode.ForRead)
-
             For Each EntityGroup As cACADElementInfoGroup In Me.dg_Layertable.DataSource
                 If Not EntityGroup.NewLayerName = String.Empty OrElse EntityGroup.Deleteobjects Then
 
@@ -245,8 +243,6 @@ Public Class UC_Layertrans
 
 
         Dim newLayerOID As ObjectId = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.createLayer(ta, AcadDoc.Database, EntityGroup.NewLayerName, 7, -1, 0, "", True, True, 0)
-
-        Dim modelSpace As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(ta, AcadDoc.Database, OpenMode.ForRead)
 
         For Each ent As cACADElementInfo In EntityGroup.Elements
 

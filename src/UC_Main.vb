@@ -7,11 +7,9 @@ Imports System.IO
 Imports System.Collections.Specialized
 Imports System.ComponentModel
 Public Class UC_Main
-    Private sellayers() As String
 
     Private Sub cmdIsolateLayer_Click(sender As Object, e As EventArgs) Handles cmdIsolateLayer.Click
         Dim lay As String
-        Dim ID As ObjectId
 
         Dim trans As Transaction = Nothing
         Dim DocLock As DocumentLock = Nothing
@@ -23,7 +21,7 @@ Public Class UC_Main
             DocLock = doc.LockDocument
 
             trans = doc.TransactionManager.StartTransaction
-            ID = TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
+            TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
             ''Temporären Layer zum Darstellen aktuell machen
             TORTERIOAcTools.setActiveLayer(trans, doc.Database, lay, True, True)
             ' This first transaction is committed before the prompts, so the layer set-up is in
@@ -132,7 +130,6 @@ Public Class UC_Main
 
         Try
             Dim lay As String
-            Dim ID As ObjectId
 
             lay = "ISHTEMP"
 
@@ -141,7 +138,7 @@ Public Class UC_Main
             DocLock = doc.LockDocument
 
             trans = doc.TransactionManager.StartTransaction
-            ID = TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
+            TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
             'ob layer sichtbar ist (falls temporär vorher vergessen) 
             TORTERIOAcTools.setActiveLayer(trans, doc.Database, lay, True, True)
             trans.Commit()
@@ -218,10 +215,6 @@ Public Class UC_Main
 
     Private Sub cmd_CutXRef_Click(sender As Object, e As EventArgs) Handles cmd_CutXRef.Click
         Try
-            Dim lay As String
-
-            lay = "ISHTEMP"
-
             Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
 
             Dim p1res As PromptPointResult = doc.Editor.GetPoint("Ersten Punkt wählen")
@@ -272,7 +265,6 @@ Public Class UC_Main
                         ' Xref definitions with an empty path are skipped entirely.
                         If bTR.PathName.Length > 0 Then
                             Dim nPath = bTR.PathName
-                            Dim qfi As New System.IO.FileInfo(bTR.PathName)
 
                             ' A path that does not exist as stored is retried relative to the
                             ' folder of the open drawing. Path.Combine returns a rooted path
@@ -447,7 +439,6 @@ Public Class UC_Main
 
         Try
             Dim lay As String
-            Dim ID As ObjectId
 
             lay = "ISHTEMP"
 
@@ -457,7 +448,7 @@ Public Class UC_Main
             DocLock = doc.LockDocument
 
             trans = doc.TransactionManager.StartTransaction
-            ID = TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
+            TORTERIOAcTools.createLayer(trans, doc.Database, lay, 7, -1, 0, "", True, True, 0)
 
             'ob layer sichtbar ist (falls temporär vorher vergessen) 
             TORTERIOAcTools.setActiveLayer(trans, doc.Database, lay, True, True)
@@ -524,8 +515,6 @@ Public Class UC_Main
             ' Header clicks report RowIndex -1 and are ignored here.
             If e.RowIndex >= 0 AndAlso e.RowIndex < dg_DetaiInfo.Rows.Count Then
                 If e.ColumnIndex = 0 Then
-                    Dim cell As Object = dg_DetaiInfo.Rows(e.RowIndex).Cells(e.ColumnIndex)
-                    Dim lay = "ISHTEMP"
                     Dim el As cEntityInfo = dg_DetaiInfo.Rows(e.RowIndex).DataBoundItem
                     ' forceOpenOnLockedLayer = True lets the layer be toggled even when it is
                     ' locked. The row's LayerFrozen is updated so the read-only checkbox mirrors
@@ -611,7 +600,6 @@ Public Class UC_Main
                     If bTR.IsFromExternalReference Then
                         If bTR.PathName.Length > 0 Then
                             Dim nPath = bTR.PathName
-                            Dim qfi As New System.IO.FileInfo(bTR.PathName)
 
                             If Not File.Exists(nPath) Then
                                 nPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(doc.Name), nPath)
@@ -657,7 +645,6 @@ Public Class UC_Main
                                                 ' any named linetype get a layer copy.
                                                 If nEnt.Linetype <> "Continuous" Then
                                                     Dim lRec As LayerTableRecord = xTrans.GetObject(nEnt.LayerId, OpenMode.ForRead)
-                                                    Dim laName = nEnt.Layer & "_" & nEnt.Linetype
                                                     Dim lID = TORTERIOAcTools.createLayerCopy(xTrans, xdb, lRec, False)
                                                     nEnt.LayerId = lID
                                                 End If
@@ -673,7 +660,6 @@ Public Class UC_Main
                                         Dim nEnt As Entity = xTrans.GetObject(id2, OpenMode.ForWrite, False, True)
                                         If nEnt.Linetype <> "Continuous" Then
                                             Dim lRec As LayerTableRecord = xTrans.GetObject(nEnt.LayerId, OpenMode.ForRead)
-                                            Dim laName = nEnt.Layer & "_" & nEnt.Linetype
                                             Dim lID = TORTERIOAcTools.createLayerCopy(xTrans, xdb, lRec, False)
                                             nEnt.LayerId = lID
                                         End If
@@ -739,7 +725,6 @@ Public Class UC_Main
                     If bTR.IsFromExternalReference Then
                         If bTR.PathName.Length > 0 Then
                             Dim nPath = bTR.PathName
-                            Dim qfi As New System.IO.FileInfo(bTR.PathName)
 
                             If Not File.Exists(nPath) Then
                                 nPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(doc.Name), nPath)
@@ -760,7 +745,6 @@ Public Class UC_Main
                                     For Each id2 As ObjectId In bTR2
                                         Dim nEnt As Entity = xTrans.GetObject(id2, OpenMode.ForWrite, False, True)
                                         If nEnt.IsAProxy Then
-                                            Dim pEnt = CType(nEnt, ProxyEntity)
 
                                             Try
 

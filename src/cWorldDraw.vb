@@ -13,7 +13,7 @@ Public Class cWorldDraw
 
     Private TestLine As Autodesk.AutoCAD.DatabaseServices.Line
     Protected Overrides Function Sampler(ByVal prompts As Autodesk.AutoCAD.EditorInput.JigPrompts) As Autodesk.AutoCAD.EditorInput.SamplerStatus
-        Dim pre As Autodesk.AutoCAD.EditorInput.PromptPointResult = prompts.AcquirePoint()
+        prompts.AcquirePoint()
 
         ' Every sample reports OK, so the preview is redrawn on each cursor move.
         Return Autodesk.AutoCAD.EditorInput.SamplerStatus.OK
