@@ -31,7 +31,7 @@ Public Module ImportXRef
                     mLayerTabellenRecord.IsLocked = False
                     mLockedLayer.Add(mLayerTabellenRecord.Name)
                 End If
-                '----- Status mLayerTabellenRecordmerken
+                '----- Status merken
                 If mLayerTabellenRecord.IsFrozen = False Then
                     If mLayerTabellenRecord.Name.Contains("|") Then
                         mActLayer &= mLayerTabellenRecord.Name.Split("|")(1) & ";"
@@ -45,9 +45,9 @@ Public Module ImportXRef
             Dim mBT As BlockTable = mTransaction.GetObject(mDocument.Database.BlockTableId, OpenMode.ForRead)
             '1. Alle Bloecke Listen, die nicht in einer XRef sind
             For Each mBTId As ObjectId In mBT
-                Dim mBTR1 As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForRead)
-                If mBTR1.IsFromExternalReference = False Then
-                    mBlkLst.Add(mBTR1.Name, mBTR1.Name)
+                Dim mBlock As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForRead)
+                If mBlock.IsFromExternalReference = False Then
+                    mBlkLst.Add(mBlock.Name, mBlock.Name)
                 End If
             Next
 
@@ -58,12 +58,12 @@ Public Module ImportXRef
                 If TypeOf (mEnt) Is BlockReference Then
                     Dim mBR As BlockReference = mEnt
                     If mBR.BlockTableRecord.IsNull = False Then
-                        Dim mBTR2 As BlockTableRecord = mTransaction.GetObject(mBR.BlockTableRecord, OpenMode.ForRead)
-                        If mBTR2.IsFromExternalReference AndAlso mBTR2.PathName.Length > 0 Then
+                        Dim mRefBlock As BlockTableRecord = mTransaction.GetObject(mBR.BlockTableRecord, OpenMode.ForRead)
+                        If mRefBlock.IsFromExternalReference AndAlso mRefBlock.PathName.Length > 0 Then
                             ' Each xref load runs in its own transaction. Earlier changes are
                             ' committed first, and the load is committed right after, so path and
                             ' transform are read while the reference is still open.
-                            Dim mString2Load As String = mBTR2.PathName
+                            Dim mString2Load As String = mRefBlock.PathName
                             Dim mXRefMat As Matrix3d = mBR.BlockTransform
                             mTransaction.Commit()
                             mTransaction.Dispose()
@@ -96,10 +96,10 @@ Public Module ImportXRef
             ' ";;WALL;DOOR;;" contains ";DOOR;" but not ";DO;". This test is case-sensitive.
             mActLayer = ";" & mActLayer & ";"
             For Each mBTId As ObjectId In mBT
-                Dim mBTR3 As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForWrite)
+                Dim mBlock As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForWrite)
                 ' Only blocks created by the import: the xrefs themselves keep their content.
-                If mBlkLst.ContainsKey(mBTR3.Name) = False AndAlso Not mBTR3.IsFromExternalReference Then
-                    For Each mEntId As ObjectId In mBTR3
+                If mBlkLst.ContainsKey(mBlock.Name) = False AndAlso Not mBlock.IsFromExternalReference Then
+                    For Each mEntId As ObjectId In mBlock
                         ' The last argument opens entities even on locked layers. Erased entities
                         ' are not opened.
                         Dim mENT As Entity = mTransaction.GetObject(mEntId, OpenMode.ForWrite, False, True)

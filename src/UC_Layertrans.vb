@@ -164,17 +164,17 @@ Public Class UC_Layertrans
         Dim filestream As IO.FileStream = Nothing
 
         Try
-            Dim dlgSaveFile As New Windows.Forms.OpenFileDialog
+            Dim dlgOpenFile As New Windows.Forms.OpenFileDialog
 
-            If Not My.Settings.as_LastLayerSavePath = String.Empty AndAlso IO.Directory.Exists(My.Settings.as_LastLayerSavePath) Then dlgSaveFile.InitialDirectory = My.Settings.as_LastLayerSavePath
-            dlgSaveFile.Filter = "Layerkonfig|*.TORTERIOLay"
+            If Not My.Settings.as_LastLayerSavePath = String.Empty AndAlso IO.Directory.Exists(My.Settings.as_LastLayerSavePath) Then dlgOpenFile.InitialDirectory = My.Settings.as_LastLayerSavePath
+            dlgOpenFile.Filter = "Layerkonfig|*.TORTERIOLay"
 
-            Dim res As DialogResult = dlgSaveFile.ShowDialog
+            Dim res As DialogResult = dlgOpenFile.ShowDialog
 
             If res = Windows.Forms.DialogResult.OK Then
 
-                My.Settings.as_LastLayerSavePath = IO.Path.GetDirectoryName(dlgSaveFile.FileName)
-                filestream = New IO.FileStream(dlgSaveFile.FileName, IO.FileMode.Open)
+                My.Settings.as_LastLayerSavePath = IO.Path.GetDirectoryName(dlgOpenFile.FileName)
+                filestream = New IO.FileStream(dlgOpenFile.FileName, IO.FileMode.Open)
                 Dim binformatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
                 binformatter.AssemblyFormat = Runtime.Serialization.Formatters.FormatterAssemblyStyle.Simple
 
@@ -310,10 +310,10 @@ Public Class UC_Layertrans
 
             While goOn
 
-                Dim PrSelObjOpt As PromptEntityResult = AcadDoc.Editor.GetEntity("Element wählen")
+                Dim PrSelObjRes As PromptEntityResult = AcadDoc.Editor.GetEntity("Element wählen")
 
-                If PrSelObjOpt.Status = PromptStatus.OK Then
-                    Dim selectedEntity As Entity = DirectCast(AcadTrans.GetObject(PrSelObjOpt.ObjectId, OpenMode.ForRead), Entity)
+                If PrSelObjRes.Status = PromptStatus.OK Then
+                    Dim selectedEntity As Entity = DirectCast(AcadTrans.GetObject(PrSelObjRes.ObjectId, OpenMode.ForRead), Entity)
 
                     Dim modelSpace As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(AcadTrans, AcadDoc.Database, OpenMode.ForWrite)
                     For Each objID As ObjectId In modelSpace

@@ -29,7 +29,7 @@ Public Class UC_Main
             trans.Commit()
 
             Dim bContinue = True
-            Dim selbox As New StringDictionary
+            Dim pickedLayers As New StringDictionary
 
             trans = doc.TransactionManager.StartTransaction
 
@@ -44,8 +44,8 @@ Public Class UC_Main
                     Dim ent As Entity = trans.GetObject(nId, OpenMode.ForRead)
                     ' StringDictionary keys are case-insensitive, so layer names differing only in
                     ' case count as the same picked layer.
-                    If Not selbox.ContainsKey(ent.Layer) Then
-                        selbox.Add(ent.Layer, ent.Layer)
+                    If Not pickedLayers.ContainsKey(ent.Layer) Then
+                        pickedLayers.Add(ent.Layer, ent.Layer)
                     End If
                 Else
                     ' Any result other than OK, such as Enter or cancel, ends picking.
@@ -58,7 +58,7 @@ Public Class UC_Main
             ' frozen, are left as they are.
             For Each layid As ObjectId In layTable
                 Dim layRec As LayerTableRecord = trans.GetObject(layid, OpenMode.ForWrite)
-                If Not selbox.ContainsKey(layRec.Name) AndAlso layid <> doc.Database.Clayer Then
+                If Not pickedLayers.ContainsKey(layRec.Name) AndAlso layid <> doc.Database.Clayer Then
                     layRec.IsFrozen = True
                 End If
             Next
@@ -305,12 +305,12 @@ Public Class UC_Main
                                 ' Erased ids and entities on frozen layers are skipped. The inner
                                 ' Try swallows per-entity errors so that one unreadable entity
                                 ' does not abort the whole xref.
-                                For Each layid As ObjectId In msSource
-                                    If layid.IsValid = True Then
-                                        If layid.IsErased = False Then
-                                            If layid.IsEffectivelyErased = False Then
+                                For Each entId As ObjectId In msSource
+                                    If entId.IsValid = True Then
+                                        If entId.IsErased = False Then
+                                            If entId.IsEffectivelyErased = False Then
                                                 Try
-                                                    Dim lent As Entity = xTrans.GetObject(layid, OpenMode.ForRead)
+                                                    Dim lent As Entity = xTrans.GetObject(entId, OpenMode.ForRead)
                                                     Dim layRc As LayerTableRecord = xTrans.GetObject(lent.LayerId, OpenMode.ForRead)
                                                     If Not layRc.IsFrozen Then
                                                         If IsInFilter(lent, LL, UR, bref.BlockTransform) Then
@@ -655,8 +655,8 @@ Public Class UC_Main
 
                                 Dim BT As BlockTable = xTrans.GetObject(xdb.BlockTableId, OpenMode.ForWrite, False, True)
                                 For Each bid As ObjectId In BT
-                                    Dim bTR2 As BlockTableRecord = xTrans.GetObject(bid, OpenMode.ForWrite, False, True)
-                                    For Each id2 As ObjectId In bTR2
+                                    Dim xBTR As BlockTableRecord = xTrans.GetObject(bid, OpenMode.ForWrite, False, True)
+                                    For Each id2 As ObjectId In xBTR
                                         Dim nEnt As Entity = xTrans.GetObject(id2, OpenMode.ForWrite, False, True)
                                         If nEnt.Linetype <> "Continuous" Then
                                             Dim lRec As LayerTableRecord = xTrans.GetObject(nEnt.LayerId, OpenMode.ForRead)
@@ -741,8 +741,8 @@ Public Class UC_Main
 
                                 Dim BT As BlockTable = xTrans.GetObject(xdb.BlockTableId, OpenMode.ForWrite, False, True)
                                 For Each bid As ObjectId In BT
-                                    Dim bTR2 As BlockTableRecord = xTrans.GetObject(bid, OpenMode.ForWrite, False, True)
-                                    For Each id2 As ObjectId In bTR2
+                                    Dim xBTR As BlockTableRecord = xTrans.GetObject(bid, OpenMode.ForWrite, False, True)
+                                    For Each id2 As ObjectId In xBTR
                                         Dim nEnt As Entity = xTrans.GetObject(id2, OpenMode.ForWrite, False, True)
                                         If nEnt.IsAProxy Then
 

@@ -44,7 +44,7 @@ Public Class cMain
         Dim lreg As Boolean
         lreg = TORTERIO.RegUpdate.Registration.Registration.TORTERIO_isregistered("ZalnoVel", "50", "1", fi.LastWriteTime.ToString("yyyyMMdd"), False, False, "", False)
         If lreg = True Then
-            Dim tRansact As Transaction = Nothing
+            Dim tTransaction As Transaction = Nothing
             Dim tDocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = Nothing
             Dim tDoc As Autodesk.AutoCAD.ApplicationServices.Document = Nothing
             tDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
@@ -61,11 +61,11 @@ Public Class cMain
                     tSelectionRes = tDoc.Editor.GetNestedEntity("Zu frierenden Layer wählen")
 
                     If tSelectionRes.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
-                        tRansact = tDoc.TransactionManager.StartTransaction()
-                        Dim tEnt As Entity = CType(tRansact.GetObject(tSelectionRes.ObjectId, OpenMode.ForRead), Entity)
+                        tTransaction = tDoc.TransactionManager.StartTransaction()
+                        Dim tEnt As Entity = CType(tTransaction.GetObject(tSelectionRes.ObjectId, OpenMode.ForRead), Entity)
                         ' Opened with forceOpenOnLockedLayer True, so a locked layer can still be
                         ' frozen.
-                        Dim tLayer As LayerTableRecord = CType(tRansact.GetObject(tEnt.LayerId, OpenMode.ForWrite, False, True), LayerTableRecord)
+                        Dim tLayer As LayerTableRecord = CType(tTransaction.GetObject(tEnt.LayerId, OpenMode.ForWrite, False, True), LayerTableRecord)
                         Dim tLayername As String = tLayer.Name
                         ' Only xref-dependent names of the form "xref|layer" are handled. Picking
                         ' a layer of the host drawing commits without changes.
@@ -73,9 +73,9 @@ Public Class cMain
                             ' The part after the first bar is taken, e.g. "A|WALL" gives "WALL".
                             Dim tLayernameNew As String = tLayer.Name.Split("|"c)(1)
                             tLayer.IsFrozen = True
-                            Dim pLayerTable As LayerTable = CType(tRansact.GetObject(tDoc.Database.LayerTableId, OpenMode.ForWrite, False, True), LayerTable)
-                            For Each tLayiterator As ObjectId In pLayerTable
-                                Dim layer As LayerTableRecord = CType(tRansact.GetObject(tLayiterator, OpenMode.ForWrite, False, True), LayerTableRecord)
+                            Dim pLayerTable As LayerTable = CType(tTransaction.GetObject(tDoc.Database.LayerTableId, OpenMode.ForWrite, False, True), LayerTable)
+                            For Each tLayerId As ObjectId In pLayerTable
+                                Dim layer As LayerTableRecord = CType(tTransaction.GetObject(tLayerId, OpenMode.ForWrite, False, True), LayerTableRecord)
                                 ' The match ignores case. "*|wall" also freezes "B|WALL", so the
                                 ' same layer is frozen in every attached xref.
                                 If layer.Name.ToLower Like "*|" & tLayernameNew.ToLower Then
@@ -83,9 +83,9 @@ Public Class cMain
                                 End If
                             Next
                         End If
-                        tRansact.Commit()
-                        tRansact.Dispose()
-                        tRansact = Nothing
+                        tTransaction.Commit()
+                        tTransaction.Dispose()
+                        tTransaction = Nothing
                     Else
                         tRunwhile = False
                     End If
@@ -94,8 +94,8 @@ Public Class cMain
                     tDocLock = Nothing
                 End While
             Catch ex As System.Exception
-                If tRansact IsNot Nothing Then
-                    tRansact.Dispose()
+                If tTransaction IsNot Nothing Then
+                    tTransaction.Dispose()
                 End If
                 If tDocLock IsNot Nothing Then
                     tDocLock.Dispose()
@@ -106,8 +106,8 @@ Public Class cMain
                 vbNewLine & _
                 ex.Message)
             Finally
-                If tRansact IsNot Nothing Then
-                    tRansact.Dispose()
+                If tTransaction IsNot Nothing Then
+                    tTransaction.Dispose()
                 End If
                 If tDocLock IsNot Nothing Then
                     tDocLock.Dispose()
@@ -146,12 +146,12 @@ Public Class TORTERIOHighlightDetaillayer
     ''' drawing so the overrule shows the new layers. Returns the picked layer names.
     ''' </summary>
     Public Function LayerIsolate() As String()
-        Dim tRansact As Transaction = Nothing
+        Dim tTransaction As Transaction = Nothing
         Dim tDocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = Nothing
         Try
-            Dim trDocColl As New System.Collections.Specialized.StringCollection()
+            Dim tLayerNames As New System.Collections.Specialized.StringCollection()
             Dim tDoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-            tRansact = tDoc.TransactionManager.StartTransaction()
+            tTransaction = tDoc.TransactionManager.StartTransaction()
             If pOverRule Is Nothing Then
                 pOverRule = New cOverruleXRef
             End If
@@ -159,21 +159,21 @@ Public Class TORTERIOHighlightDetaillayer
             While tRunwhile = True
                 Dim tSelectionRes As PromptNestedEntityResult = tDoc.Editor.GetNestedEntity("Element auf gewünschtem Layer wählen")
                 If tSelectionRes.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
-                    Dim tEnt As Entity = CType(tRansact.GetObject(tSelectionRes.ObjectId, OpenMode.ForRead), Entity)
+                    Dim tEnt As Entity = CType(tTransaction.GetObject(tSelectionRes.ObjectId, OpenMode.ForRead), Entity)
                     pOverRule.Layers2HighLight.Add(tEnt.Layer)
-                    trDocColl.Add(tEnt.Layer)
+                    tLayerNames.Add(tEnt.Layer)
                 Else
                     tRunwhile = False
                 End If
             End While
             tDoc.Editor.Regen()
 
-            tRansact.Commit()
-            tRansact.Dispose()
-            Return trDocColl.Cast(Of String).ToArray()
+            tTransaction.Commit()
+            tTransaction.Dispose()
+            Return tLayerNames.Cast(Of String).ToArray()
         Catch ex As System.Exception
-            If tRansact IsNot Nothing Then
-                tRansact.Dispose()
+            If tTransaction IsNot Nothing Then
+                tTransaction.Dispose()
             End If
             If tDocLock IsNot Nothing Then
                 tDocLock.Dispose()

@@ -27,35 +27,35 @@ Module mReadLayerInfos
             mTransaction = mDocument.Database.TransactionManager.StartTransaction
             mDocumentLock = mDocument.LockDocument
             Dim mBTR As BlockTableRecord = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(mTransaction, mDocument.Database, OpenMode.ForRead)
-            Dim mListOFColor As New List(Of cACADElementInfo)
+            Dim mElementInfos As New List(Of cACADElementInfo)
             For Each mEntID As ObjectId In mBTR
                 Dim mEntity As Entity = mTransaction.GetObject(mEntID, OpenMode.ForRead)
-                Dim mAcessColor As New cACADElementInfo(mEntity)
-                mListOFColor.Add(mAcessColor)
+                Dim mElementInfo As New cACADElementInfo(mEntity)
+                mElementInfos.Add(mElementInfo)
             Next
 
 
             Dim mBT As BlockTable = mTransaction.GetObject(mDocument.Database.BlockTableId, OpenMode.ForRead)
-            For Each mBlockTableRecord As ObjectId In mBT
-                Dim mBTR1 As BlockTableRecord = mTransaction.GetObject(mBlockTableRecord, OpenMode.ForRead)
+            For Each mBTId As ObjectId In mBT
+                Dim mBlock As BlockTableRecord = mTransaction.GetObject(mBTId, OpenMode.ForRead)
 
-                If Not mBTR1.IsFromExternalReference AndAlso mBlockTableRecord <> mBTR.ObjectId Then
-                    If mBTR1.Database.Filename = mDocument.Database.Filename Then
-                        If mBTR1.Database.Filename.Contains("R041") Then
+                If Not mBlock.IsFromExternalReference AndAlso mBTId <> mBTR.ObjectId Then
+                    If mBlock.Database.Filename = mDocument.Database.Filename Then
+                        If mBlock.Database.Filename.Contains("R041") Then
                             Diagnostics.Debug.Print("")
                         End If
                         ' Model space, read above, is left out here. Entities of paper space and block
                         ' definitions are included.
-                        For Each mEntID As ObjectId In mBTR1
+                        For Each mEntID As ObjectId In mBlock
                             Dim mEntity As Entity = mTransaction.GetObject(mEntID, OpenMode.ForRead)
-                            Dim mAcessColor As New cACADElementInfo(mEntity)
-                            mListOFColor.Add(mAcessColor)
+                            Dim mElementInfo As New cACADElementInfo(mEntity)
+                            mElementInfos.Add(mElementInfo)
                         Next
                     End If
                 End If
             Next
 
-            ReadLayerinfos = mListOFColor
+            ReadLayerinfos = mElementInfos
 
         Catch ex As Exception
             MsgBox("Es ist folgender Fehler aufgetreten:" & vbCrLf & ex.ToString)
