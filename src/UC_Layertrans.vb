@@ -117,7 +117,7 @@ Public Class UC_Layertrans
                     If Not entgroup.NewLayerName = String.Empty OrElse entgroup.Deleteobjects Then
                         If LoadedLayernames Is Nothing Then
                             LoadedLayernames = New List(Of cACADElementInfo)
-                            LoadedLayernames.Add(DirectCast(entgroup.GetAcadElementInfo, cACADElementInfo))
+                            LoadedLayernames.Add(entgroup.GetAcadElementInfo)
 
                         Else
 
@@ -133,7 +133,7 @@ Public Class UC_Layertrans
                             Next
 
                             If addnewLayer = True Then
-                                LoadedLayernames.Add(DirectCast(entgroup.GetAcadElementInfo, cACADElementInfo))
+                                LoadedLayernames.Add(entgroup.GetAcadElementInfo)
 
                             End If
 
@@ -239,7 +239,7 @@ Public Class UC_Layertrans
     End Sub
 
 
-    Private Function ChangeElements(AcadDoc As Document, ta As Transaction, EntityGroup As cACADElementInfoGroup, Color2ByLayer As Boolean, Linetype2ByLayer As Boolean, Lineweight2ByLayer As Boolean)
+    Private Sub ChangeElements(AcadDoc As Document, ta As Transaction, EntityGroup As cACADElementInfoGroup, Color2ByLayer As Boolean, Linetype2ByLayer As Boolean, Lineweight2ByLayer As Boolean)
 
 
         Dim newLayerOID As ObjectId = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.createLayer(ta, AcadDoc.Database, EntityGroup.NewLayerName, 7, -1, 0, "", True, True, 0)
@@ -271,7 +271,7 @@ Public Class UC_Layertrans
                 End If
             End If
         Next
-    End Function
+    End Sub
 
     Private Sub cmd_GenLayerName_Click(sender As Object, e As EventArgs) Handles cmd_GenLayerName.Click
         Try

@@ -32,7 +32,7 @@ Public Class cACADElementInfoGroup
     ''' <summary>
     ''' Returns a flat copy without Elements or ObjectID.
     ''' </summary>
-    Public ReadOnly Property GetAcadElementInfo
+    Public ReadOnly Property GetAcadElementInfo As cACADElementInfo
         Get
             Dim tRetOBJ As New cACADElementInfo
             tRetOBJ.Layername = Me.Layername
@@ -48,6 +48,6 @@ Public Class cACADElementInfoGroup
     Public Function CheckElement(ent As Autodesk.AutoCAD.DatabaseServices.Entity) As Boolean
         ' All five values must match exactly as strings. A different color or lineweight text
         ' means the entity is not part of this group.
-        Return If(Me.Layername = ent.Layer AndAlso Me.Color = ent.Color.ToString AndAlso Me.Linetype = ent.Linetype.ToString AndAlso Me.Lineweight = ent.LineWeight.ToString AndAlso Me.Objecttype = ent.ToString.Replace("Autodesk.AutoCAD.DatabaseServices.", ""), True, False)
+        Return Me.Layername = ent.Layer AndAlso Me.Color = ent.Color.ToString AndAlso Me.Linetype = ent.Linetype.ToString AndAlso Me.Lineweight = ent.LineWeight.ToString AndAlso Me.Objecttype = ent.ToString.Replace("Autodesk.AutoCAD.DatabaseServices.", "")
     End Function
 End Class

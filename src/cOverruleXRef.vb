@@ -106,7 +106,7 @@ Public Class cOverruleXRef
 
                 Else
                     Dim vd As ViewportDraw = CType(cd, ViewportDraw)
-                    If ((Me.Layers2HighLight IsNot Nothing) AndAlso (Me.Layers2HighLight.Count <> 0) AndAlso (Me.Layers2HighLight.Contains(mEntity.Layer) = False) AndAlso (Me.Layers2HighLight.Contains(mEntity.Layer) = False) AndAlso ((TypeOf (mEntity) Is BlockReference) = False)) Then
+                    If ((Me.Layers2HighLight IsNot Nothing) AndAlso (Me.Layers2HighLight.Count <> 0) AndAlso (Me.Layers2HighLight.Contains(mEntity.Layer) = False) AndAlso ((TypeOf (mEntity) Is BlockReference) = False)) Then
 
                     Else
                         MyBase.ViewportDraw(mEntity, vd)
